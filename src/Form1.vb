@@ -108,6 +108,7 @@ Public Class Form1
             TextBox1.Enabled = False
             ListBox1.Enabled = False
             ListBox2.Enabled = False
+            ListBox1.Capture = False
             Dim barFolder As String = Application.StartupPath + "\" + ToFolderName(BarName) + "吧"
             Directory.CreateDirectory(barFolder)
             For Index As Integer = 0 To albumName.Length - 1
@@ -241,6 +242,7 @@ Flag2:
         TextBox1.Enabled = False
         ListBox1.Enabled = False
         ListBox2.Enabled = False
+        ListBox2.Capture = False
         Dim albumFolder As String = Application.StartupPath + "\" + ToFolderName(BarName) + "吧\" + ToFolderName(Index)
         Directory.CreateDirectory(Application.StartupPath + "\" + ToFolderName(BarName) + "吧")
         Directory.CreateDirectory(albumFolder)
