@@ -93,7 +93,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Puts the page text in HtmlCode instead of returning it. Errors are swallowed by On Error
-    ''' Resume Next, so a failed request leaves HtmlCode unchanged.
+    ''' Resume Next, so a failed request leaves HtmlCode as Nothing.
     ''' </summary>
     Private Sub DownloadString(ByVal address As String)
         On Error Resume Next
@@ -122,6 +122,10 @@ Public Class Form1
                     Over = False
                     Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + albumName(Index).ToString + "/" + Page
                     DownloadString(Link)
+                    If HtmlCode Is Nothing Then
+                        MsgBox("下载错误！可能是网络连接异常！")
+                        GoTo Flag2
+                    End If
                     Over = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
                     If Over Then
                         instance = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
@@ -197,6 +201,8 @@ Flag2:
             Threading.Thread.Sleep(10)
             Application.DoEvents()
         End While
+        RemoveHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback2
+        RemoveHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
         client.Dispose()
     End Sub
 
@@ -250,6 +256,10 @@ Flag2:
             Over = False
             Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + Index + "/" + Page
             DownloadString(Link)
+            If HtmlCode Is Nothing Then
+                MsgBox("下载错误！可能是网络连接异常！")
+                Exit Do
+            End If
             Over = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
             If Over Then
                 instance = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")

@@ -58,6 +58,31 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    ' Runs the action, closing the message box that it shows, and returns the box's text.
+    Private Function MessageOf(ByVal action As Action) As String
+        Dim message As String = Nothing
+        WhilePumping(action,
+                     Function()
+                         Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f IsNot form)
+                         If box Is Nothing Then Return False
+                         message = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
+                         box.Close()
+                         Return True
+                     End Function)
+        Return message
+    End Function
+
+    ' Double-clicks the list while no page can be fetched, and returns the message shown.
+    Private Function DownloadWhileUnreachable(ByVal list As ListBox) As String
+        Dim served As IWebProxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
+        Try
+            Return MessageOf(Sub() DoubleClick(list))
+        Finally
+            WebRequest.DefaultWebProxy = served
+        End Try
+    End Function
+
     Private Function Downloaded(ByVal album As String) As String()
         Dim folder As String = Path.Combine(barFolder, album)
         If Not Directory.Exists(folder) Then Return New String() {}
@@ -85,19 +110,11 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub UnknownForumEnteredWithEnterShowsTheError()
-        Dim message As String = Nothing
-        WhilePumping(Sub()
-                         form.TextBox1.Text = "nothing"
-                         GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance) _
-                             .Invoke(form.TextBox1, New Object() {New KeyPressEventArgs(ChrW(13))})
-                     End Sub,
-                     Function()
-                         Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f IsNot form)
-                         If box Is Nothing Then Return False
-                         message = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
-                         box.Close()
-                         Return True
-                     End Function)
+        Dim message As String = MessageOf(Sub()
+                                              form.TextBox1.Text = "nothing"
+                                              GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance) _
+                                                  .Invoke(form.TextBox1, New Object() {New KeyPressEventArgs(ChrW(13))})
+                                          End Sub)
         Assert.StartsWith("分析错误", message)
         Assert.Empty(form.ListBox1.Items)
         Assert.Empty(form.ListBox2.Items)
@@ -110,6 +127,9 @@ Public Class Form1Tests
         DoubleClick(form.ListBox2)
         Assert.False(Directory.Exists(barFolder))
         form.ListBox2.SelectedIndex = 2
+        ' A page that can't be fetched stops the download with a message, and a later try gets every picture.
+        Assert.StartsWith("下载错误", DownloadWhileUnreachable(form.ListBox2))
+        AssertIdle()
         DoubleClick(form.ListBox2)
         Assert.Equal(Served("甲"), Downloaded("甲"))
         Assert.Empty(Downloaded("丙"))
@@ -120,6 +140,8 @@ Public Class Form1Tests
     Public Sub DoubleClickOnTheSummaryLineDownloadsEveryAlbum()
         Analyse("t")
         form.ListBox1.SelectedIndex = 4
+        Assert.StartsWith("下载错误", DownloadWhileUnreachable(form.ListBox1))
+        AssertIdle()
         DoubleClick(form.ListBox1)
         For Each album In albums.Keys
             Assert.Equal(Served(album), Downloaded(album))
