@@ -70,7 +70,7 @@ Public Class Form1
                 ' shows the error message. A non-numeric count makes CDbl throw into the same
                 ' path.
                 For index5 As Integer = 0 To albumPicNum.Length - 1
-                    Num = Num + CDbl(albumPicNum(index5).ToString)
+                    Num = Num + CDbl(albumPicNum(index5))
                 Next
                 ListBox1.Items.Add("贴吧名称：" + BarName + "吧")
                 ListBox1.Items.Add("相册总数：" & albumName.Length)
@@ -78,7 +78,7 @@ Public Class Form1
                 ListBox1.Items.Add("")
                 ListBox1.Items.Add(">>双击下载所有图片<<")
                 For index4 As Integer = 0 To albumName.Length - 1
-                    ListBox2.Items.Add(albumName(index4).ToString + "(" + albumPicNum(index4).ToString + ")")
+                    ListBox2.Items.Add(albumName(index4) + "(" + albumPicNum(index4) + ")")
                 Next
             Catch ex As Exception
                 MsgBox("分析错误！可能是网络连接异常，该贴吧不存在，或该贴吧没有相册！")
@@ -112,7 +112,7 @@ Public Class Form1
             Dim barFolder As String = Application.StartupPath + "\" + ToFolderName(BarName) + "吧"
             Directory.CreateDirectory(barFolder)
             For Index As Integer = 0 To albumName.Length - 1
-                Dim albumFolder As String = barFolder + "\" + ToFolderName(albumName(Index).ToString)
+                Dim albumFolder As String = barFolder + "\" + ToFolderName(albumName(Index))
                 Directory.CreateDirectory(albumFolder)
                 Page = 1
                 ' filename is a String counter: "1" + ".jpg" gives "1.jpg", while + 1 adds
@@ -120,7 +120,7 @@ Public Class Form1
                 filename = 1
                 Do
                     Over = False
-                    Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + albumName(Index).ToString + "/" + Page
+                    Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + albumName(Index) + "/" + Page
                     DownloadString(Link)
                     If HtmlCode Is Nothing Then
                         MsgBox("下载错误！可能是网络连接异常！")
@@ -138,7 +138,7 @@ Public Class Form1
                             ' try errnum is 2 and the loop exits. A picture that fails twice is
                             ' skipped but still uses up a file number.
                             Do
-                                ToolStripStatusLabel1.Text = filename & "/" & albumPicNum(Index).ToString & "," & (Index + 1) & "/" & albumName.Length & "," & errnum
+                                ToolStripStatusLabel1.Text = filename & "/" & albumPicNum(Index) & "," & (Index + 1) & "/" & albumName.Length & "," & errnum
                                 ToolStripProgressBar1.Value = 0
                                 DownLoadFileInBackground2(ImageLink, albumFolder + "\" + filename + ".jpg")
                                 ' Button1.Text doubles as the state flag. The cancel branch in
@@ -193,8 +193,8 @@ Flag2:
     Private Sub DownLoadFileInBackground2(ByVal Address As String, ByVal FileName As String)
         Dim URL As System.Uri = New System.Uri(Address)
         Finish = False
-        AddHandler client.DownloadFileCompleted, New System.ComponentModel.AsyncCompletedEventHandler(AddressOf DownloadFileCallback2)
-        AddHandler client.DownloadProgressChanged, New System.Net.DownloadProgressChangedEventHandler(AddressOf DownloadProgressCallback)
+        AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback2
+        AddHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
         On Error Resume Next
         client.DownloadFileAsync(URL, FileName)
         While Not Finish
@@ -241,7 +241,7 @@ Flag2:
     Private Sub ListBox2_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListBox2.MouseDoubleClick
         ' A double-click on empty space leaves SelectedIndex at -1.
         If ListBox2.SelectedIndex < 0 Then Exit Sub
-        Dim Index As String = albumName(ListBox2.SelectedIndex).ToString
+        Dim Index As String = albumName(ListBox2.SelectedIndex)
         Page = 1
         filename = 1
         Button1.Text = "取消"
@@ -268,7 +268,7 @@ Flag2:
                     ImageLink = "http://imgsrc.baidu.com/forum/mpic/item/" + instance(index3).Value + ".jpg"
                     On Error Resume Next
                     Do
-                        ToolStripStatusLabel1.Text = filename + "/" + albumPicNum(ListBox2.SelectedIndex).ToString + "," + errnum
+                        ToolStripStatusLabel1.Text = filename + "/" + albumPicNum(ListBox2.SelectedIndex) + "," + errnum
                         ToolStripProgressBar1.Value = 0
                         DownLoadFileInBackground2(ImageLink, albumFolder + "\" + filename + ".jpg")
                         If Button1.Text = "分析" Then
