@@ -19,7 +19,7 @@ Public Class Form1
     Dim albumName() As String
     Dim albumPicNum() As String
     Dim client As New WebClient
-    Dim instance As MatchCollection
+    Dim matches As MatchCollection
     Dim Finish As Boolean
     Dim Over As Boolean
     Dim DownloadErr As Boolean
@@ -31,8 +31,8 @@ Public Class Form1
             albumName = Nothing
             albumPicNum = Nothing
             Page = 1
-            Dim a As String = 0
-            Dim b As String = 0
+            Dim nameCount As String = 0
+            Dim picNumCount As String = 0
             Try
                 Do
                     Over = False
@@ -45,20 +45,20 @@ Public Class Form1
                     End If
                     Over = Regex.IsMatch(HtmlCode, "(?<=albumName:"").*?(?="",)")
                     If Over Then
-                        instance = Regex.Matches(HtmlCode, "(?<=albumName:"").*?(?="",)")
-                        For index As Integer = 0 To instance.Count - 1
+                        matches = Regex.Matches(HtmlCode, "(?<=albumName:"").*?(?="",)")
+                        For index As Integer = 0 To matches.Count - 1
                             ' ReDim Preserve grows the array by one per match. Names and counts
                             ' use separate counters, and ListBox2 indexes both, so the n-th count
                             ' must belong to the n-th name.
-                            ReDim Preserve albumName(a)
-                            albumName(a) = instance(index).Value
-                            a = a + 1
+                            ReDim Preserve albumName(nameCount)
+                            albumName(nameCount) = matches(index).Value
+                            nameCount = nameCount + 1
                         Next
-                        instance = Regex.Matches(HtmlCode, "(?<=albumPicNum:"").*?(?="",)")
-                        For index2 As Integer = 0 To instance.Count - 1
-                            ReDim Preserve albumPicNum(b)
-                            albumPicNum(b) = instance(index2).Value
-                            b = b + 1
+                        matches = Regex.Matches(HtmlCode, "(?<=albumPicNum:"").*?(?="",)")
+                        For index As Integer = 0 To matches.Count - 1
+                            ReDim Preserve albumPicNum(picNumCount)
+                            albumPicNum(picNumCount) = matches(index).Value
+                            picNumCount = picNumCount + 1
                         Next
                     End If
                     ' Page is a String. With a number, + adds, so "1" becomes "2"; between strings
@@ -69,16 +69,16 @@ Public Class Form1
                 ' If no album was found, albumPicNum is Nothing, so this throws and the Catch
                 ' shows the error message. A non-numeric count makes CDbl throw into the same
                 ' path.
-                For index5 As Integer = 0 To albumPicNum.Length - 1
-                    Num = Num + CDbl(albumPicNum(index5))
+                For index As Integer = 0 To albumPicNum.Length - 1
+                    Num = Num + CDbl(albumPicNum(index))
                 Next
                 ListBox1.Items.Add("贴吧名称：" + BarName + "吧")
                 ListBox1.Items.Add("相册总数：" & albumName.Length)
                 ListBox1.Items.Add("图片总数：" & Num)
                 ListBox1.Items.Add("")
                 ListBox1.Items.Add(">>双击下载所有图片<<")
-                For index4 As Integer = 0 To albumName.Length - 1
-                    ListBox2.Items.Add(albumName(index4) + "(" + albumPicNum(index4) + ")")
+                For index As Integer = 0 To albumName.Length - 1
+                    ListBox2.Items.Add(albumName(index) + "(" + albumPicNum(index) + ")")
                 Next
             Catch ex As Exception
                 MsgBox("分析错误！可能是网络连接异常，该贴吧不存在，或该贴吧没有相册！")
@@ -128,10 +128,10 @@ Public Class Form1
                     End If
                     Over = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
                     If Over Then
-                        instance = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
-                        For index3 As Integer = 0 To instance.Count - 1
+                        matches = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
+                        For picIndex As Integer = 0 To matches.Count - 1
                             errnum = 0
-                            ImageLink = "http://imgsrc.baidu.com/forum/mpic/item/" + instance(index3).Value + ".jpg"
+                            ImageLink = "http://imgsrc.baidu.com/forum/mpic/item/" + matches(picIndex).Value + ".jpg"
                             On Error Resume Next
                             ' Each picture is tried at most twice. After the first try errnum is
                             ' 1, and the loop repeats only if DownloadErr is set. After the second
@@ -241,7 +241,7 @@ Flag2:
     Private Sub ListBox2_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListBox2.MouseDoubleClick
         ' A double-click on empty space leaves SelectedIndex at -1.
         If ListBox2.SelectedIndex < 0 Then Exit Sub
-        Dim Index As String = albumName(ListBox2.SelectedIndex)
+        Dim album As String = albumName(ListBox2.SelectedIndex)
         Page = 1
         filename = 1
         Button1.Text = "取消"
@@ -249,12 +249,12 @@ Flag2:
         ListBox1.Enabled = False
         ListBox2.Enabled = False
         ListBox2.Capture = False
-        Dim albumFolder As String = Application.StartupPath + "\" + ToFolderName(BarName) + "吧\" + ToFolderName(Index)
+        Dim albumFolder As String = Application.StartupPath + "\" + ToFolderName(BarName) + "吧\" + ToFolderName(album)
         Directory.CreateDirectory(Application.StartupPath + "\" + ToFolderName(BarName) + "吧")
         Directory.CreateDirectory(albumFolder)
         Do
             Over = False
-            Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + Index + "/" + Page
+            Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + album + "/" + Page
             DownloadString(Link)
             If HtmlCode Is Nothing Then
                 MsgBox("下载错误！可能是网络连接异常！")
@@ -262,10 +262,10 @@ Flag2:
             End If
             Over = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
             If Over Then
-                instance = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
-                For index3 As Integer = 0 To instance.Count - 1
+                matches = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
+                For picIndex As Integer = 0 To matches.Count - 1
                     errnum = 0
-                    ImageLink = "http://imgsrc.baidu.com/forum/mpic/item/" + instance(index3).Value + ".jpg"
+                    ImageLink = "http://imgsrc.baidu.com/forum/mpic/item/" + matches(picIndex).Value + ".jpg"
                     On Error Resume Next
                     Do
                         ToolStripStatusLabel1.Text = filename + "/" + albumPicNum(ListBox2.SelectedIndex) + "," + errnum
