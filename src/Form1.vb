@@ -21,7 +21,7 @@ Public Class Form1
     Dim client As New WebClient
     Dim matches As MatchCollection
     Dim Finish As Boolean
-    Dim Over As Boolean
+    Dim Found As Boolean
     Dim DownloadErr As Boolean
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
@@ -35,7 +35,7 @@ Public Class Form1
             Dim picNumCount As String = 0
             Try
                 Do
-                    Over = False
+                    Found = False
                     Link = "http://tieba.baidu.com/" + TextBox1.Text + "/tupian/view/" + Page
                     DownloadString(Link)
                     If Page = 1 Then
@@ -43,8 +43,8 @@ Public Class Form1
                         ' this name, not the typed text.
                         BarName = Regex.Match(HtmlCode, "(?<=var forumName = "").*?(?="";)").Value
                     End If
-                    Over = Regex.IsMatch(HtmlCode, "(?<=albumName:"").*?(?="",)")
-                    If Over Then
+                    Found = Regex.IsMatch(HtmlCode, "(?<=albumName:"").*?(?="",)")
+                    If Found Then
                         matches = Regex.Matches(HtmlCode, "(?<=albumName:"").*?(?="",)")
                         For index As Integer = 0 To matches.Count - 1
                             ' ReDim Preserve grows the array by one per match. Names and counts
@@ -64,7 +64,7 @@ Public Class Form1
                     ' Page is a String. With a number, + adds, so "1" becomes "2"; between strings
                     ' in Link, + concatenates.
                     Page = Page + 1
-                Loop Until Over = False
+                Loop Until Found = False
                 Dim Num As Integer
                 ' If no album was found, albumPicNum is Nothing, so this throws and the Catch
                 ' shows the error message. A non-numeric count makes CDbl throw into the same
@@ -119,15 +119,15 @@ Public Class Form1
                 ' numerically.
                 filename = 1
                 Do
-                    Over = False
+                    Found = False
                     Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + albumName(Index) + "/" + Page
                     DownloadString(Link)
                     If HtmlCode Is Nothing Then
                         MsgBox("下载错误！可能是网络连接异常！")
-                        GoTo Flag2
+                        GoTo AllDone
                     End If
-                    Over = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
-                    If Over Then
+                    Found = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
+                    If Found Then
                         matches = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
                         For picIndex As Integer = 0 To matches.Count - 1
                             errnum = 0
@@ -147,21 +147,21 @@ Public Class Form1
                                 ' leaving.
                                 If Button1.Text = "分析" Then
                                     Kill(albumFolder + "\" + filename + ".jpg")
-                                    GoTo Flag
+                                    GoTo PageDone
                                 End If
                                 errnum = errnum + 1
                                 If errnum > 1 Then Exit Do
                             Loop While DownloadErr
                             filename = filename + 1
                         Next
-Flag:
+PageDone:
                         ' Skips all remaining pages and albums after a cancel.
-                        If Button1.Text = "分析" Then GoTo Flag2
+                        If Button1.Text = "分析" Then GoTo AllDone
                     End If
                     Page = Page + 1
-                Loop Until Over = False
+                Loop Until Found = False
             Next
-Flag2:
+AllDone:
             Button1.Text = "分析"
             ToolStripStatusLabel1.Text = "空闲"
             ToolStripProgressBar1.Value = 0
@@ -253,15 +253,15 @@ Flag2:
         Directory.CreateDirectory(Application.StartupPath + "\" + ToFolderName(BarName) + "吧")
         Directory.CreateDirectory(albumFolder)
         Do
-            Over = False
+            Found = False
             Link = "http://tieba.baidu.com/" + BarName + "/tupian/getalbum/" + album + "/" + Page
             DownloadString(Link)
             If HtmlCode Is Nothing Then
                 MsgBox("下载错误！可能是网络连接异常！")
                 Exit Do
             End If
-            Over = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
-            If Over Then
+            Found = Regex.IsMatch(HtmlCode, "(?<=picID: ').*?(?=',)")
+            If Found Then
                 matches = Regex.Matches(HtmlCode, "(?<=picID: ').*?(?=',)")
                 For picIndex As Integer = 0 To matches.Count - 1
                     errnum = 0
@@ -273,18 +273,18 @@ Flag2:
                         DownLoadFileInBackground2(ImageLink, albumFolder + "\" + filename + ".jpg")
                         If Button1.Text = "分析" Then
                             Kill(albumFolder + "\" + filename + ".jpg")
-                            GoTo Flag
+                            GoTo PageDone
                         End If
                         errnum = errnum + 1
                         If errnum > 1 Then Exit Do
                     Loop While DownloadErr
                     filename = filename + 1
                 Next
-Flag:
+PageDone:
                 If Button1.Text = "分析" Then Exit Do
             End If
             Page = Page + 1
-        Loop Until Over = False
+        Loop Until Found = False
         Button1.Text = "分析"
         ToolStripStatusLabel1.Text = "空闲"
         ToolStripProgressBar1.Value = 0
