@@ -140,7 +140,7 @@ Public Class Form1
                             Do
                                 ToolStripStatusLabel1.Text = filename & "/" & albumPicNum(Index) & "," & (Index + 1) & "/" & albumName.Length & "," & errnum
                                 ToolStripProgressBar1.Value = 0
-                                DownLoadFileInBackground2(ImageLink, albumFolder + "\" + filename + ".jpg")
+                                DownloadFileAndWait(ImageLink, albumFolder + "\" + filename + ".jpg")
                                 ' Button1.Text doubles as the state flag. The cancel branch in
                                 ' Button1_Click sets it back to "分析" while the download call is
                                 ' pumping messages. The partly written file is deleted before
@@ -187,13 +187,13 @@ AllDone:
     End Function
 
     ''' <summary>
-    ''' Blocks the caller until DownloadFileCallback2 sets Finish. It pumps messages with DoEvents
+    ''' Blocks the caller until DownloadFileCallback sets Finish. It pumps messages with DoEvents
     ''' so the cancel button and progress bar keep working. Only one file is in flight at a time.
     ''' </summary>
-    Private Sub DownLoadFileInBackground2(ByVal Address As String, ByVal FileName As String)
+    Private Sub DownloadFileAndWait(ByVal Address As String, ByVal FileName As String)
         Dim URL As System.Uri = New System.Uri(Address)
         Finish = False
-        AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback2
+        AddHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback
         AddHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
         On Error Resume Next
         client.DownloadFileAsync(URL, FileName)
@@ -201,12 +201,12 @@ AllDone:
             Threading.Thread.Sleep(10)
             Application.DoEvents()
         End While
-        RemoveHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback2
+        RemoveHandler client.DownloadFileCompleted, AddressOf DownloadFileCallback
         RemoveHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
         client.Dispose()
     End Sub
 
-    Private Sub DownloadFileCallback2(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    Private Sub DownloadFileCallback(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         Finish = True
         If e.Error IsNot Nothing Then
             DownloadErr = True
@@ -221,7 +221,7 @@ AllDone:
     End Sub
 
     ''' <summary>
-    ''' Releases the polling loop in DownLoadFileInBackground2 when the form closes mid-download.
+    ''' Releases the polling loop in DownloadFileAndWait when the form closes mid-download.
     ''' </summary>
     Private Sub Form1_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Finish = True
@@ -270,7 +270,7 @@ AllDone:
                     Do
                         ToolStripStatusLabel1.Text = filename + "/" + albumPicNum(ListBox2.SelectedIndex) + "," + errnum
                         ToolStripProgressBar1.Value = 0
-                        DownLoadFileInBackground2(ImageLink, albumFolder + "\" + filename + ".jpg")
+                        DownloadFileAndWait(ImageLink, albumFolder + "\" + filename + ".jpg")
                         If Button1.Text = "分析" Then
                             Kill(albumFolder + "\" + filename + ".jpg")
                             GoTo PageDone
