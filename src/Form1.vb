@@ -229,7 +229,7 @@ AllDone:
 
     Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox1.KeyPress
         ' Enter starts the same analysis as the button.
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = ControlChars.Cr Then
             Button1_Click(Nothing, Nothing)
         End If
     End Sub

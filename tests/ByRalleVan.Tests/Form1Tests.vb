@@ -113,7 +113,7 @@ Public Class Form1Tests
         Dim message As String = MessageOf(Sub()
                                               form.TextBox1.Text = "nothing"
                                               GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance) _
-                                                  .Invoke(form.TextBox1, New Object() {New KeyPressEventArgs(ChrW(13))})
+                                                  .Invoke(form.TextBox1, New Object() {New KeyPressEventArgs(ControlChars.Cr)})
                                           End Sub)
         Assert.StartsWith("分析错误", message)
         Assert.Empty(form.ListBox1.Items)
